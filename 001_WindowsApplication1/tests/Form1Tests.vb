@@ -1,0 +1,34 @@
+Public Class Form1Tests
+
+    Private Const Completed As String = "worker progress changed to completed"
+
+    Private Shared Sub ClickDoWork(ByVal f As Form1)
+        CType(f.Controls("DoWorkBtn"), Button).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ExplicitRun_ShowsProgressToCompletion_IgnoresClicksWhileBusy_ThenRunsAgain()
+        Using running As New RunningForm1()
+            running.Act(AddressOf ClickDoWork)
+            Assert.Equal("Explicitly setting UIThread for progress events.", running.Read(Function(f) f.Text))
+
+            ' A click while the run is busy changes nothing, not even the title.
+            Threading.Thread.Sleep(1000)
+            running.Act(Sub(f)
+                            CType(f.Controls("cbExplicit"), CheckBox).Checked = False
+                            ClickDoWork(f)
+                        End Sub)
+            Assert.Equal("Explicitly setting UIThread for progress events.", running.Read(Function(f) f.Text))
+
+            Dim seen = running.SeenUntil("TextBox1", Completed)
+            Assert.Contains("worker progress changed to 100%", seen)
+
+            ' A click after completion starts a new run.
+            running.Act(AddressOf ClickDoWork)
+            Assert.Equal("Auto-Detecting the UIThread for progress events.", running.Read(Function(f) f.Text))
+            running.SeenUntil("TextBox1", "worker progress changed to 100%")
+            running.SeenUntil("TextBox1", Completed)
+        End Using
+    End Sub
+
+End Class
