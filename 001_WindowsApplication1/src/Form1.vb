@@ -22,7 +22,7 @@ Public Class Form1
                 Me.Text = "Explicitly setting UIThread for progress events."
 
             Else
-                m_worker = New BackgroundWorkerThreadSafe(Dispatcher.CurrentDispatcher())
+                m_worker = New BackgroundWorkerThreadSafe(Nothing)
                 Me.Text = "Auto-Detecting the UIThread for progress events."
             End If
 

@@ -1,3 +1,5 @@
+Imports System.ComponentModel
+
 Public Class Form1Tests
 
     Private Const Completed As String = "worker progress changed to completed"
@@ -29,6 +31,34 @@ Public Class Form1Tests
             running.SeenUntil("TextBox1", "worker progress changed to 100%")
             running.SeenUntil("TextBox1", Completed)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutoDetectRun_ShowsProgressToCompletion()
+        Using running As New RunningForm1()
+            running.Act(Sub(f)
+                            CType(f.Controls("cbExplicit"), CheckBox).Checked = False
+                            ClickDoWork(f)
+                        End Sub)
+            Assert.Equal("Auto-Detecting the UIThread for progress events.", running.Read(Function(f) f.Text))
+
+            Dim seen = running.SeenUntil("TextBox1", Completed)
+            Assert.Contains("worker progress changed to 100%", seen)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutDispatcher_AThrowingSubscriberDoesNotStopTheNext()
+        Dim worker As New BackgroundWorkerThreadSafe(Nothing) With {.WorkerReportsProgress = True}
+        Dim reached As Integer = 0
+        AddHandler worker.ProgressChanged, Sub(sender As Object, e As ProgressChangedEventArgs)
+                                               Throw New InvalidOperationException("first subscriber fails")
+                                           End Sub
+        AddHandler worker.ProgressChanged, Sub(sender As Object, e As ProgressChangedEventArgs) reached = e.ProgressPercentage
+
+        worker.ReportProgress(42)
+
+        Assert.Equal(42, reached)
     End Sub
 
 End Class
