@@ -8,6 +8,11 @@ Public Class Form1Tests
         CType(f.Controls("DoWorkBtn"), Button).PerformClick()
     End Sub
 
+    Private Shared Sub UntickAndClickDoWork(ByVal f As Form1)
+        CType(f.Controls("cbExplicit"), CheckBox).Checked = False
+        ClickDoWork(f)
+    End Sub
+
     <Fact>
     Public Sub ExplicitRun_ShowsProgressToCompletion_IgnoresClicksWhileBusy_ThenRunsAgain()
         Using running As New RunningForm1()
@@ -16,10 +21,7 @@ Public Class Form1Tests
 
             ' A click while the run is busy changes nothing, not even the title.
             Threading.Thread.Sleep(1000)
-            running.Act(Sub(f)
-                            CType(f.Controls("cbExplicit"), CheckBox).Checked = False
-                            ClickDoWork(f)
-                        End Sub)
+            running.Act(AddressOf UntickAndClickDoWork)
             Assert.Equal("Explicitly setting UIThread for progress events.", running.Read(Function(f) f.Text))
 
             Dim seen = running.SeenUntil("TextBox1", Completed)
@@ -36,10 +38,7 @@ Public Class Form1Tests
     <Fact>
     Public Sub AutoDetectRun_ShowsProgressToCompletion()
         Using running As New RunningForm1()
-            running.Act(Sub(f)
-                            CType(f.Controls("cbExplicit"), CheckBox).Checked = False
-                            ClickDoWork(f)
-                        End Sub)
+            running.Act(AddressOf UntickAndClickDoWork)
             Assert.Equal("Auto-Detecting the UIThread for progress events.", running.Read(Function(f) f.Text))
 
             Dim seen = running.SeenUntil("TextBox1", Completed)
