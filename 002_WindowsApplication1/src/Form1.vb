@@ -68,7 +68,8 @@ Public Class Form1
     End Sub
 
     Sub MyWork(ByVal sender As Object, ByVal e As DoWorkEventArgs)
-        Me.TextBox1.Text = "hello from background worker"
+        ' DoWork runs on a thread-pool thread, so the text box is set through Invoke on its own thread.
+        Me.Invoke(New SetTextCallback(AddressOf SetText), New Object() {Me.TextBox1, "hello from background worker"})
     End Sub
 
     ''' <summary>

@@ -4,10 +4,16 @@ Imports System.Threading
 Public Class Form1Tests
 
     <Fact>
-    Public Sub ShownForm_TextBoxIsWrittenByTheBackgroundWorker()
-        Using running As New RunningForm1()
-            running.SeenUntil("TextBox1", "hello from background worker")
-        End Using
+    Public Sub ShownForm_TextBoxIsWrittenByTheBackgroundWorker_ThroughTheWindowsThread()
+        ' As under a debugger: a control touched from another thread throws.
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Using running As New RunningForm1()
+                running.SeenUntil("TextBox1", "hello from background worker")
+            End Using
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
     End Sub
 
     <Fact>
