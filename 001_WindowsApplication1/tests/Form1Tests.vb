@@ -27,11 +27,9 @@ Public Class Form1Tests
             Dim seen = running.SeenUntil("TextBox1", Completed)
             Assert.Contains("worker progress changed to 100%", seen)
 
-            ' A click after completion starts a new run.
+            ' A click after completion starts a new run (AutoDetectRun follows such a run to its end).
             running.Act(AddressOf ClickDoWork)
             Assert.Equal("Auto-Detecting the UIThread for progress events.", running.Read(Function(f) f.Text))
-            running.SeenUntil("TextBox1", "worker progress changed to 100%")
-            running.SeenUntil("TextBox1", Completed)
         End Using
     End Sub
 
