@@ -75,14 +75,10 @@ Public Class ThreadSafeBackgroundWorker : Inherits Control
     '''     Please note that exceptions can be handled via the DoWorkDelegate.
     ''' </remarks>
     Private Sub OnDoWorkEndAsync(ByVal iar As IAsyncResult)
-        Dim result As AsyncResult = Nothing
         ' This callback runs on the handler's thread-pool thread. AsyncDelegate is the single
         ' handler whose BeginInvoke produced iar, so the cast holds.
-        result = DirectCast(iar, AsyncResult)
-        Dim caller As Object = Nothing
-        caller = result.AsyncDelegate
-        Dim d As DoWorkEventHandler = Nothing
-        d = DirectCast(caller, DoWorkEventHandler)
+        Dim result As AsyncResult = DirectCast(iar, AsyncResult)
+        Dim d As DoWorkEventHandler = DirectCast(result.AsyncDelegate, DoWorkEventHandler)
         Try
             ' EndInvoke must follow every BeginInvoke to release its resources, and it rethrows
             ' the handler's exception. A failure is only written to the debug output, never
