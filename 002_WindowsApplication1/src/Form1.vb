@@ -5,8 +5,8 @@ Public Class Form1
 
     ' This delegate enables asynchronous calls for setting
     ' the text property on a TextBox control.
-    Delegate Sub SetTextCallback(ByVal [_Control] As Control, _
-                           ByVal [Text] As String)
+    Delegate Sub SetTextCallback(ByVal control As Control, _
+                           ByVal text As String)
 
     ' This thread is used to demonstrate both thread-safe and
     ' unsafe ways to call a Windows Forms control.
@@ -37,8 +37,8 @@ Public Class Form1
 
     End Sub
 
-    Private Sub SetText(ByVal [_Control] As Control, ByVal [text] As String)
-        [_Control].Text = [text]
+    Private Sub SetText(ByVal control As Control, ByVal text As String)
+        control.Text = text
     End Sub
 
     Private Sub ThreadProcSafe()
