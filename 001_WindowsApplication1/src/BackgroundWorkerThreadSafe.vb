@@ -37,26 +37,27 @@ Public Class BackgroundWorkerThreadSafe
 
 
     ''' <summary>
-    ''' Formal functiond to RaiseEventAndExecuteItInAnExplicitOrUIThread
+    ''' Calls each subscriber of _event with args: through the explicit dispatcher if one is given, else
+    ''' through the first subscriber that implements ISynchronizeInvoke, else on the raising thread.
     ''' </summary>
-    Private Shared Sub RaiseEventAndExecuteItInAnExplicitOrUIThread(ByVal _event As System.MulticastDelegate, ByVal _ParamArray_args() As Object, ByVal ExplicitThreadSynchronizationDispatcher As Windows.Threading.Dispatcher)
+    Private Shared Sub RaiseEventAndExecuteItInAnExplicitOrUIThread(ByVal _event As System.MulticastDelegate, ByVal args() As Object, ByVal ExplicitThreadSynchronizationDispatcher As Windows.Threading.Dispatcher)
         If _event IsNot Nothing Then
             If _event.GetInvocationList().Length > 0 Then
-                Dim m_SynchronizedControlForThreads As ISynchronizeInvoke = Nothing
+                Dim synchronizedControl As ISynchronizeInvoke = Nothing
 
 
-                Dim _eventTmp As System.MulticastDelegate
-                For Each _eventTmp In _event.GetInvocationList
+                Dim subscriber As System.MulticastDelegate
+                For Each subscriber In _event.GetInvocationList
                     ' The first subscriber whose target implements ISynchronizeInvoke (such as a
                     ' Form) is kept for this raise, so it also marshals every later subscriber in
                     ' the list.
-                    If ExplicitThreadSynchronizationDispatcher Is Nothing AndAlso m_SynchronizedControlForThreads Is Nothing AndAlso GetType(ISynchronizeInvoke).IsAssignableFrom(_eventTmp.Target.GetType) AndAlso _eventTmp.Target.GetType.IsAbstract = False Then
+                    If ExplicitThreadSynchronizationDispatcher Is Nothing AndAlso synchronizedControl Is Nothing AndAlso GetType(ISynchronizeInvoke).IsAssignableFrom(subscriber.Target.GetType) AndAlso subscriber.Target.GetType.IsAbstract = False Then
                         '. Find one for implicit thread synchronization
                         Try
-                            m_SynchronizedControlForThreads = CType(_eventTmp.Target, ISynchronizeInvoke)
+                            synchronizedControl = CType(subscriber.Target, ISynchronizeInvoke)
                         Catch ex As Exception
                             Debug.WriteLine(ex.ToString)
-                            m_SynchronizedControlForThreads = Nothing
+                            synchronizedControl = Nothing
                         End Try
                     End If
 
@@ -67,24 +68,24 @@ Public Class BackgroundWorkerThreadSafe
                             ' Dispatcher.Invoke blocks the worker until the handler finishes on
                             ' the dispatcher thread. A handler's exception is only logged, and the
                             ' remaining subscribers still run.
-                            ExplicitThreadSynchronizationDispatcher.Invoke(_eventTmp, _ParamArray_args)
+                            ExplicitThreadSynchronizationDispatcher.Invoke(subscriber, args)
                         Catch ex As Exception
                             Debug.WriteLine(ex.ToString)
                             '. Thread already finished....
                         End Try
                     Else
-                        If m_SynchronizedControlForThreads Is Nothing Then
+                        If synchronizedControl Is Nothing Then
                             Try
                                 ' No dispatcher and no control found yet, so the handler runs on
                                 ' the raising thread.
-                                _eventTmp.DynamicInvoke(_ParamArray_args)
+                                subscriber.DynamicInvoke(args)
                             Catch ex As Exception
                                 Debug.WriteLine(ex.ToString)
                                 '. Thread already finished....
                             End Try
                         Else
                             Try
-                                m_SynchronizedControlForThreads.Invoke(_eventTmp, _ParamArray_args) '. This is going to be called on the thread which created the Control (normally should be: UI thread)
+                                synchronizedControl.Invoke(subscriber, args) '. This is going to be called on the thread which created the Control (normally should be: UI thread)
                             Catch ex As Exception
                                 Debug.WriteLine(ex.ToString)
                                 '. Thread already finished....
