@@ -29,7 +29,7 @@ Public Class Form1
             m_worker.WorkerReportsProgress = True
             AddHandler m_worker.DoWork, AddressOf MyDoWork
             AddHandler m_worker.ProgressChanged, AddressOf MyProgressChanged
-            AddHandler m_worker.RunWorkerCompleted, AddressOf RunWorkerCompleted
+            AddHandler m_worker.RunWorkerCompleted, AddressOf MyRunWorkerCompleted
 
             m_worker.RunWorkerAsync()
         End If
@@ -39,7 +39,7 @@ Public Class Form1
     Public Sub MyDoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
         ' There are 100 steps of 100 ms, so about 10 seconds of reports ending at 100%, then one
         ' more second before completion.
-        For i As Integer = 1 To 100 Step 1
+        For i As Integer = 1 To 100
             Thread.Sleep(100)
             m_worker.ReportProgress(i)
         Next
@@ -52,7 +52,7 @@ Public Class Form1
         Me.TextBox1.Text = "worker progress changed to " & e.ProgressPercentage.ToString() + "%"
     End Sub
 
-    Public Sub RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
+    Public Sub MyRunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
         Me.TextBox1.Text = "worker progress changed to completed"
     End Sub
 
